@@ -56,6 +56,19 @@ Public Class Sf0i
         Public SubmittedOn As DateTime
     End Structure
 
+    Public Sub New()
+        _candidates = New List(Of Candidate)
+        _interviewers = New List(Of Interviewer)
+        _schedule = New Dictionary(Of DateTime, Interview)
+        _feedbacks = New List(Of Feedback)
+        _logs = New List(Of String)
+        _settings = New Settings With {
+            .MaxInterviewPerDay = 5,
+            .DefaultDurationMinutes = 60,
+            .LogActivity = True
+        }
+        GenerateSampleData()
+    End Sub
     Private Sub GenerateSampleData()
         ' === Sample Candidates ===
         Dim sampleCandidates() As String = {

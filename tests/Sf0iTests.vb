@@ -1,0 +1,100 @@
+Imports System.IO
+Imports Xunit
+
+Public Class Sf0iTests
+    Private Function TempFile() As String
+        Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+    End Function
+
+    <Fact>
+    Public Sub StartLoadsSampleDataAndRegistersCandidates()
+        Dim sf As New Sf0i()
+        Assert.Equal(3, CInt(sf.GetAllCandidates().Count))
+        sf.RegisterCandidate("Ann Lee", "ann@x.com", 4, "ann.pdf")
+        Dim all = sf.GetAllCandidates()
+        Assert.Equal(4, CInt(all.Count))
+        Dim c = sf.FindCandidateByID(all(3).ID)
+        Assert.Equal("Ann Lee", CStr(c.Name))
+        Assert.Equal("Pending", CStr(c.Status))
+        Assert.Null(sf.FindCandidateByID("CAND_none").ID)
+    End Sub
+
+    <Fact>
+    Public Sub SearchMatchesNameOrEmailIgnoringCase()
+        Dim sf As New Sf0i()
+        Dim byName = sf.SearchCandidatesByKeyword("JANE")
+        Assert.Equal(1, CInt(byName.Count))
+        Assert.Equal("Jane Smith", CStr(byName(0).Name))
+        Dim byEmail = sf.SearchCandidatesByKeyword("robert.b@")
+        Assert.Equal("Robert Brown", CStr(byEmail(0).Name))
+    End Sub
+
+    <Fact>
+    Public Sub InterviewersAvailableAndFound()
+        Dim sf As New Sf0i()
+        Dim available = sf.GetAvailableInterviewers()
+        Assert.Equal(2, CInt(available.Count))
+        For Each i In available
+            Assert.NotEqual("INTV1003", CStr(i.ID))
+        Next
+        sf.AddInterviewer("INTV2000", "Tom Ray", "QA", True, 3)
+        Assert.Equal("Tom Ray", CStr(sf.FindInterviewerByID("INTV2000").Name))
+        Assert.Equal(3, CInt(sf.GetAvailableInterviewers().Count))
+    End Sub
+
+    <Fact>
+    Public Sub CandidatesReportListsEveryCandidate()
+        Dim sf As New Sf0i()
+        Dim file = TempFile()
+        sf.ExportCandidatesReport(file)
+        Dim text = IO.File.ReadAllText(file)
+        Assert.StartsWith("Candidate Report", text)
+        Assert.Contains("Name: John Doe", text)
+        Assert.Contains("Name: Robert Brown", text)
+        Assert.Contains("Experience Level: 5", text)
+    End Sub
+
+    <Fact>
+    Public Sub ReportFileWritesOneLinePerProperty()
+        Dim sf As New Sf0i()
+        Dim file = TempFile()
+        sf.GenerateInterviewReportFile(New Sf0i.TimelineEntry With {.Message = "hello"}, file)
+        Dim lines = IO.File.ReadAllLines(file)
+        Assert.Contains("Message".PadRight(20) & ": hello", lines)
+        Assert.Contains("Level".PadRight(20) & ": [null]", lines)
+        Assert.Equal(3 + 3, lines.Length)
+    End Sub
+
+    <Fact>
+    Public Sub ExportToXmlRoundTrips()
+        Dim sf As New Sf0i()
+        Dim timeline As New List(Of Sf0i.TimelineEntry)
+        sf.UpdateInterviewTimeline(timeline, "first", "Info")
+        Dim file = TempFile()
+        sf.ExportToXML(timeline, file)
+        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(List(Of Sf0i.TimelineEntry)))
+        Using reader As New StreamReader(file)
+            Dim back = CType(serializer.Deserialize(reader), List(Of Sf0i.TimelineEntry))
+            Assert.Equal("first", back.Single().Message)
+            Assert.Equal("Info", CStr(back.Single().Level))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WordCountScoreIsClampedFromOneToFive()
+        Dim sf As New Sf0i()
+        Assert.Equal(5, sf.GetWordCountScore("strong communication skills"))
+        Assert.Equal(1, sf.GetWordCountScore("xyz qwerty"))
+    End Sub
+
+    <Fact>
+    Public Sub TimelineAddsStampedEntry()
+        Dim sf As New Sf0i()
+        Dim timeline As New List(Of Sf0i.TimelineEntry)
+        Dim before = Now
+        sf.UpdateInterviewTimeline(timeline, "called", 2)
+        Assert.Equal("called", timeline.Single().Message)
+        Assert.Equal(2, CInt(timeline.Single().Level))
+        Assert.InRange(timeline.Single().Timestamp, before, Now)
+    End Sub
+End Class
