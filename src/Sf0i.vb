@@ -166,8 +166,19 @@ Public Class Sf0i
         ' Assigning through the indexer rather than Add means a booking at a StartTime already
         ' held replaces that session instead of throwing.
         _schedule(time) = newInterview
+        SetCandidateStatus(candidateID, "Scheduled")
+        AddHistory($"Scheduled {session}: candidate {candidateID} with interviewer {interviewerID} at {time}")
 
         Return
+    End Sub
+    Private Sub SetCandidateStatus(candidateID As String, status As String)
+        Dim index As Integer = _candidates.FindIndex(Function(c) c.ID = candidateID)
+        Dim updated As Candidate = _candidates(index)
+        updated.Status = status
+        _candidates(index) = updated
+    End Sub
+    Private Sub AddHistory(message As String)
+        If _settings.LogActivity Then _logs.Add($"{Now:yyyy-MM-dd HH:mm:ss} {message}")
     End Sub
     Private Function CandidateExists(id As String) As Boolean
         Return (From c In _candidates
@@ -178,7 +189,7 @@ Public Class Sf0i
                 Where i.ID = id).Any()
     End Function
     Private Function CanScheduleInterviewPerDay(interviewerID As String, day As DateTime) As Boolean
-        Dim todayInterviewCount As Integer = 61
+        Dim todayInterviewCount As Integer = _schedule.Values.Where(Function(i) i.InterviewerID = interviewerID AndAlso i.StartTime.Date = day.Date).Count()
         Return todayInterviewCount < _settings.MaxInterviewPerDay
     End Function
     Public Function GetInterviewerSchedule(interviewerID As String)

@@ -97,4 +97,51 @@ Public Class Sf0iTests
         Assert.Equal(2, CInt(timeline.Single().Level))
         Assert.InRange(timeline.Single().Timestamp, before, Now)
     End Sub
+
+    Private Function CandidateID(sf As Sf0i, index As Integer) As String
+        Return CStr(sf.GetAllCandidates()(index).ID)
+    End Function
+
+    <Fact>
+    Public Sub ScheduleChecksIDsAndDailyLimit()
+        Dim sf As New Sf0i()
+        Dim day = Today.AddDays(2).AddHours(9)
+        Dim john = CandidateID(sf, 0)
+        sf.ScheduleInterview(john, "INTV1001", day, "Room 1", "Onsite")
+        Dim sessions = sf.GetInterviewerSchedule("INTV1001")
+        Assert.Equal(1, CInt(sessions.Count))
+        Assert.Equal(john, CStr(sessions(0).CandidateID))
+        Assert.Equal(day.AddMinutes(60), CDate(sessions(0).EndTime))
+        Assert.Equal(1, sf.CountTotalInterviews())
+        Assert.Throws(Of ArgumentException)(Sub() sf.ScheduleInterview("CAND_none", "INTV1001", day, Nothing, Nothing))
+        Assert.Throws(Of ArgumentException)(Sub() sf.ScheduleInterview(john, "INTV9999", day, Nothing, Nothing))
+        For offset = 1 To 4
+            sf.ScheduleInterview(john, "INTV1001", day.AddHours(offset), Nothing, Nothing)
+        Next
+        Assert.Throws(Of InvalidOperationException)(Sub() sf.ScheduleInterview(john, "INTV1001", day.AddHours(6), Nothing, Nothing))
+        sf.ScheduleInterview(john, "INTV1001", day.AddDays(1), Nothing, Nothing)
+        Assert.Equal(6, sf.CountTotalInterviews())
+    End Sub
+
+    <Fact>
+    Public Sub ScheduledCandidatesAreListedUntilCompleted()
+        Dim sf As New Sf0i()
+        Dim jane = CandidateID(sf, 1)
+        sf.ScheduleInterview(jane, "INTV1002", Today.AddDays(1).AddHours(10), Nothing, Nothing)
+        Dim waiting = sf.GetScheduledCandidatesWithoutCompletedInterview()
+        Assert.Equal(1, CInt(waiting.Count))
+        Assert.Equal(jane, CStr(waiting(0).ID))
+        Assert.Equal("Scheduled", CStr(sf.FindCandidateByID(jane).Status))
+    End Sub
+
+    <Fact>
+    Public Sub HistoryRecordsScheduling()
+        Dim sf As New Sf0i()
+        Dim jane = CandidateID(sf, 1)
+        sf.ScheduleInterview(jane, "INTV1002", Today.AddDays(1).AddHours(10), Nothing, Nothing)
+        Dim line = sf.GetInterviewHistory().Single()
+        Assert.Contains(jane, line)
+        Assert.Contains("INTV1002", line)
+        Assert.Contains(CStr(sf.GetInterviewerSchedule("INTV1002")(0).SessionID), line)
+    End Sub
 End Class
