@@ -204,7 +204,7 @@ Public Class Sf0i
             Throw New ArgumentOutOfRangeException("Rating must be between 1 and 5.")
         End If
 
-        ' The session ID is not looked up, so feedback for an unknown session is still stored.
+        ' Feedback for an unknown session is still stored and changes nothing else.
         Dim fb As New Feedback With {
             .FeedbackID = GenerateID("FBK"),
             .InterviewSessionID = sessionID,
@@ -214,12 +214,22 @@ Public Class Sf0i
         }
         _feedbacks.Add(fb)
         Dim res = FindInterviewBySessionID(sessionID)
+        If res IsNot Nothing Then
+            Dim completed As Interview = res
+            completed.Status = "Completed"
+            _schedule(completed.StartTime) = completed
+            If HasCandidateCompletedInterview(completed.CandidateID) Then
+                SetCandidateStatus(completed.CandidateID, GetOutcomeForFeedback(completed.CandidateID))
+            End If
+        End If
+        AddHistory($"Feedback {fb.FeedbackID} for session {sessionID}: rating {rating}")
         Return
     End Sub
     Private Function FindInterviewBySessionID(sessionID) As Object
         Dim match = (From i In _schedule.Values
                      Where i.SessionID = sessionID).FirstOrDefault()
-        Return Nothing
+        If match.SessionID Is Nothing Then Return Nothing
+        Return match
     End Function
     Private Function HasCandidateCompletedInterview(candidateID As String) As Boolean
         ' All returns True on an empty sequence, so a candidate with no sessions at all counts
@@ -227,7 +237,7 @@ Public Class Sf0i
         Return _schedule.Values.All(Function(i) i.CandidateID <> candidateID OrElse i.Status = "Completed")
     End Function
     Private Function GetOutcomeForFeedback(candidateID As String) As String
-        Dim averageRating As Object = New Object()
+        Dim averageRating As Object = GetFeedbackSummary(candidateID).AverageRating
         If averageRating >= 4.0 Then
             Return "Hired"
         ElseIf averageRating >= 3.0 Then
@@ -259,7 +269,7 @@ Public Class Sf0i
         Return _logs.ToList()
     End Function
     Public Function CountFeedbacks(candidateID As String) As Integer
-        Return 51
+        Return GetFeedbackForInterview(candidateID).Count
     End Function
 
     Public Function CountTotalInterviews() As Integer
@@ -321,8 +331,8 @@ Public Class Sf0i
                               End Function)
     End Function
     Public Function GetFeedbackSummary(candidateID As String) As Object
-        Dim feedbacks As Object = GetFeedbackForInterview(candidateID)
-        Dim summary As Object = New Object()
+        Dim feedbacks As List(Of Feedback) = GetFeedbackForInterview(candidateID)
+        Dim summary As Object = New FeedbackSummary()
         If feedbacks.Count = 0 Then
             summary.NoFeedback = True
             Return summary
@@ -395,6 +405,13 @@ Public Class Sf0i
             ' OverflowException if the result falls outside 0 to 255.
             Return CByte(Mg6s.Lm52(CInt(keys(index Mod keyCount)), value))
         End Function
+    End Class
+    Public Class FeedbackSummary
+        Public Property NoFeedback As Boolean
+        Public Property AverageRating As Double
+        Public Property FeedbackCount As Integer
+        Public Property HighRated As Boolean
+        Public Property Keywords As List(Of String)
     End Class
     ''' <summary>
     ''' A word passes the filter when a term starts with its first three letters. An empty word

@@ -144,4 +144,63 @@ Public Class Sf0iTests
         Assert.Contains("INTV1002", line)
         Assert.Contains(CStr(sf.GetInterviewerSchedule("INTV1002")(0).SessionID), line)
     End Sub
+
+    Private Function Book(sf As Sf0i, candidate As String, interviewer As String, time As Date) As String
+        sf.ScheduleInterview(candidate, interviewer, time, Nothing, Nothing)
+        For Each session In sf.GetInterviewerSchedule(interviewer)
+            If session.StartTime = time Then Return CStr(session.SessionID)
+        Next
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub FeedbackCompletesSessionAndSetsOutcome()
+        Dim sf As New Sf0i()
+        Dim john = CandidateID(sf, 0), jane = CandidateID(sf, 1), robert = CandidateID(sf, 2)
+        Dim day = Today.AddDays(1)
+        Dim johnFirst = Book(sf, john, "INTV1001", day.AddHours(9))
+        Dim johnSecond = Book(sf, john, "INTV1002", day.AddHours(11))
+        Dim janeSession = Book(sf, jane, "INTV1001", day.AddHours(13))
+        Dim robertSession = Book(sf, robert, "INTV1001", day.AddHours(15))
+
+        Assert.Throws(Of ArgumentOutOfRangeException)(Sub() sf.SubmitFeedback(johnFirst, "x", 0))
+        Assert.Throws(Of ArgumentOutOfRangeException)(Sub() sf.SubmitFeedback(johnFirst, "x", 6))
+        Assert.Equal(0, sf.CountFeedbacks(john))
+        Assert.Equal(0.0, sf.CalculateAverageRating())
+
+        sf.SubmitFeedback(johnFirst, "good", 5)
+        Assert.Equal("Completed", CStr(sf.GetInterviewerSchedule("INTV1001")(0).Status))
+        Assert.Equal("Scheduled", CStr(sf.FindCandidateByID(john).Status))
+        sf.SubmitFeedback(johnSecond, "fine", 3)
+        sf.SubmitFeedback(janeSession, "fine", 3)
+        sf.SubmitFeedback(robertSession, "weak", 2)
+        Assert.Equal("Hired", CStr(sf.FindCandidateByID(john).Status))
+        Assert.Equal("Waitlisted", CStr(sf.FindCandidateByID(jane).Status))
+        Assert.Equal("Rejected", CStr(sf.FindCandidateByID(robert).Status))
+        Assert.Equal(0, CInt(sf.GetScheduledCandidatesWithoutCompletedInterview().Count))
+        Assert.Equal(2, sf.CountFeedbacks(john))
+        Assert.Equal(13 / 4, sf.CalculateAverageRating())
+        Assert.Equal(2, CInt(sf.GetFeedbackForInterview(john).Count))
+
+        sf.SubmitFeedback("SESS_none", "lost", 1)
+        Assert.Equal(14 / 5, sf.CalculateAverageRating())
+        Assert.Equal("Rejected", CStr(sf.FindCandidateByID(robert).Status))
+    End Sub
+
+    <Fact>
+    Public Sub FeedbackSummaryAveragesAndRanksWords()
+        Dim sf As New Sf0i()
+        Dim jane = CandidateID(sf, 1)
+        Assert.True(CBool(sf.GetFeedbackSummary(jane).NoFeedback))
+        Dim first = Book(sf, jane, "INTV1001", Today.AddDays(1).AddHours(9))
+        Dim second = Book(sf, jane, "INTV1002", Today.AddDays(1).AddHours(11))
+        sf.SubmitFeedback(first, "solid design skills", 2)
+        sf.SubmitFeedback(second, "great design work", 5)
+        Dim summary = sf.GetFeedbackSummary(jane)
+        Assert.False(CBool(summary.NoFeedback))
+        Assert.Equal(3.5, CDbl(summary.AverageRating))
+        Assert.Equal(2, CInt(summary.FeedbackCount))
+        Assert.True(CBool(summary.HighRated))
+        Assert.Equal({"design", "solid", "skills", "great", "work"}, CType(summary.Keywords, List(Of String)))
+    End Sub
 End Class
