@@ -327,6 +327,15 @@ Public Class Sf0i
                                   Dim suggestions As New List(Of Date)
                                   Dim workStart As New TimeSpan(9, 0, 0)
                                   Dim workEnd As New TimeSpan(17, 0, 0)
+                                  For dayOffset As Integer = 0 To (availableTimes(1).Date - availableTimes(0).Date).Days
+                                      Dim day As Date = availableTimes(0).Date.AddDays(dayOffset)
+                                      Dim slot As Date = day.Add(workStart)
+                                      Do While slot.AddMinutes(durationMinutes) <= day.Add(workEnd)
+                                          Dim slotEnd As Date = slot.AddMinutes(durationMinutes)
+                                          If Not bookedSlots.Any(Function(b) slot < b.EndTime AndAlso slotEnd > b.StartTime) Then suggestions.Add(slot)
+                                          slot = slotEnd
+                                      Loop
+                                  Next
                                   Return suggestions
                               End Function)
     End Function
@@ -348,11 +357,16 @@ Public Class Sf0i
         End If
     End Function
     Public Sub SendInterviewInvitation(candidates As Object, interviewers As Object, time As Date)
+        Dim candidateList As List(Of Candidate) = candidates
+        Dim interviewerList As List(Of Interviewer) = interviewers
         Dim action As Action = Nothing
         action = Sub()
-                     If candidates.Count = 0 Or interviewers.Count = 0 Then Return
-                     Dim firstCandidate = candidates.First
-                     Dim availableInterviewer = interviewers.FirstOrDefault(Function(i) i.Availability AndAlso CanScheduleInterviewPerDay(i.ID, time))
+                     If candidateList.Count = 0 Or interviewerList.Count = 0 Then Return
+                     Dim firstCandidate = candidateList.First
+                     Dim availableInterviewer = interviewerList.FirstOrDefault(Function(i) i.Availability AndAlso CanScheduleInterviewPerDay(i.ID, time))
+                     If availableInterviewer.ID Is Nothing Then Return
+                     ScheduleInterview(firstCandidate.ID, availableInterviewer.ID, time, Nothing, Nothing)
+                     candidateList.RemoveAt(0)
                      action.Invoke()
                  End Sub
 
@@ -379,8 +393,9 @@ Public Class Sf0i
     Public Function FilterCandidates(parameters As Dictionary(Of String, Object))
         Dim filter As Func(Of Candidate, Boolean) = Function(c) True
         Dim minExperience As Integer = CInt(parameters("ExperienceLevel"))
-        filter = New Object()
-        Return filter
+        filter = Function(c) c.ExperienceLevel >= minExperience
+        Return (From c In _candidates
+                Where filter(c)).ToList()
     End Function
     Private Shared Sub TransformBytes(data As Byte(), keys As String(), lastIndex As Integer)
         Dim count As Integer = lastIndex

@@ -203,4 +203,52 @@ Public Class Sf0iTests
         Assert.True(CBool(summary.HighRated))
         Assert.Equal({"design", "solid", "skills", "great", "work"}, CType(summary.Keywords, List(Of String)))
     End Sub
+
+    <Fact>
+    Public Sub FilterKeepsCandidatesFromExperienceLevel()
+        Dim sf As New Sf0i()
+        Dim kept = sf.FilterCandidates(New Dictionary(Of String, Object) From {{"ExperienceLevel", 3}})
+        Assert.Equal(2, CInt(kept.Count))
+        Assert.Equal("John Doe", CStr(kept(0).Name))
+        Assert.Equal("Jane Smith", CStr(kept(1).Name))
+    End Sub
+
+    <Fact>
+    Public Async Function SuggestionsSkipBookedSlotsOverEveryDay() As Task
+        Dim sf As New Sf0i()
+        Dim day = Today.AddDays(1)
+        sf.ScheduleInterview(CandidateID(sf, 0), "INTV1001", day.AddHours(10), Nothing, Nothing)
+        Dim slots = Await sf.AutoAssignInterviewers("INTV1001", {day, day.AddDays(1)}, 60)
+        Assert.Contains(day.AddHours(9), slots)
+        Assert.DoesNotContain(day.AddHours(10), slots)
+        Assert.Contains(day.AddHours(11), slots)
+        Assert.Contains(day.AddDays(1).AddHours(10), slots)
+        Assert.Equal(day.AddDays(1).AddHours(16), slots.Last())
+        Assert.Equal(7 + 8, slots.Count)
+    End Function
+
+    <Fact>
+    Public Sub InvitationsScheduleCandidatesWhileInterviewersCanTakeThem()
+        Dim sf As New Sf0i()
+        Dim time = Today.AddDays(1).AddHours(14)
+        Dim noInterviewers = sf.GetAvailableInterviewers()
+        noInterviewers.Clear()
+        sf.SendInterviewInvitation(sf.GetAllCandidates(), noInterviewers, time)
+        Assert.Equal(0, sf.CountTotalInterviews())
+        Assert.Equal("Pending", CStr(sf.FindCandidateByID(CandidateID(sf, 0)).Status))
+
+        sf.SendInterviewInvitation(sf.GetAllCandidates(), sf.GetAvailableInterviewers(), time)
+        For index = 0 To 2
+            Assert.Equal("Scheduled", CStr(sf.FindCandidateByID(CandidateID(sf, index)).Status))
+        Next
+
+        Dim fullDay = time.AddDays(1)
+        For offset = 1 To 5
+            sf.ScheduleInterview(CandidateID(sf, 0), "INTV1001", fullDay.AddHours(-offset), Nothing, Nothing)
+            sf.ScheduleInterview(CandidateID(sf, 0), "INTV1002", fullDay.AddMinutes(-offset), Nothing, Nothing)
+        Next
+        sf.RegisterCandidate("Ann Lee", "ann@x.com", 4, "ann.pdf")
+        sf.SendInterviewInvitation(sf.SearchCandidatesByKeyword("ann@x.com"), sf.GetAvailableInterviewers(), fullDay)
+        Assert.Equal("Pending", CStr(sf.FindCandidateByID(CandidateID(sf, 3)).Status))
+    End Sub
 End Class
