@@ -251,4 +251,17 @@ Public Class Sf0iTests
         sf.SendInterviewInvitation(sf.SearchCandidatesByKeyword("ann@x.com"), sf.GetAvailableInterviewers(), fullDay)
         Assert.Equal("Pending", CStr(sf.FindCandidateByID(CandidateID(sf, 3)).Status))
     End Sub
+
+    <Fact>
+    Public Async Function ResultMailArrivesAsHtml() As Task
+        Dim maildir = Environment.GetEnvironmentVariable("SF0I_MAILDIR")
+        Assert.False(String.IsNullOrEmpty(maildir), "run the tests with tests/run.sh")
+        Dim sf As New Sf0i()
+        Await sf.SendInterviewResult("jane.smith@email.com", "Interview result", "<p>You are <b>hired</b>.</p>")
+        Dim mail = IO.File.ReadAllText(Directory.GetFiles(Path.Combine(maildir, "new")).Single())
+        Assert.Contains("To: jane.smith@email.com", mail)
+        Assert.Contains("Subject: Interview result", mail)
+        Assert.Contains("Content-Type: text/html", mail)
+        Assert.Contains("<b>hired</b>", mail)
+    End Function
 End Class
