@@ -37,6 +37,7 @@ Public Class Sf0iTests
         For Each i In available
             Assert.NotEqual("INTV1003", CStr(i.ID))
         Next
+        Assert.Equal("Sarah Lee", CStr(sf.FindInterviewerByID("INTV1003").Name))
         sf.AddInterviewer("INTV2000", "Tom Ray", "QA", True, 3)
         Assert.Equal("Tom Ray", CStr(sf.FindInterviewerByID("INTV2000").Name))
         Assert.Equal(3, CInt(sf.GetAvailableInterviewers().Count))
