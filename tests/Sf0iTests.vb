@@ -139,11 +139,11 @@ Public Class Sf0iTests
     Public Sub HistoryRecordsScheduling()
         Dim sf As New Sf0i()
         Dim jane = CandidateID(sf, 1)
-        sf.ScheduleInterview(jane, "INTV1002", Today.AddDays(1).AddHours(10), Nothing, Nothing)
+        Dim session = Book(sf, jane, "INTV1002", Today.AddDays(1).AddHours(10))
         Dim line = sf.GetInterviewHistory().Single()
+        Assert.Contains(session, line)
         Assert.Contains(jane, line)
         Assert.Contains("INTV1002", line)
-        Assert.Contains(CStr(sf.GetInterviewerSchedule("INTV1002")(0).SessionID), line)
     End Sub
 
     Private Function Book(sf As Sf0i, candidate As String, interviewer As String, time As Date) As String
