@@ -3,7 +3,7 @@ Public Class Sf0i
     Private _interviewID As String
     Private _candidates As List(Of Candidate)
     Private _interviewers As List(Of Interviewer)
-    Private _schedule As Dictionary(Of DateTime, Interview)
+    Private _schedule As Dictionary(Of (DateTime, String), Interview)
     Private _feedbacks As List(Of Feedback)
     Private _logs As List(Of String)
 
@@ -59,7 +59,7 @@ Public Class Sf0i
     Public Sub New()
         _candidates = New List(Of Candidate)
         _interviewers = New List(Of Interviewer)
-        _schedule = New Dictionary(Of DateTime, Interview)
+        _schedule = New Dictionary(Of (DateTime, String), Interview)
         _feedbacks = New List(Of Feedback)
         _logs = New List(Of String)
         _settings = New Settings With {
@@ -163,9 +163,10 @@ Public Class Sf0i
             .Mode = mode,
             .Status = "Scheduled"
         }
-        ' Assigning through the indexer rather than Add means a booking at a StartTime already
-        ' held replaces that session instead of throwing.
-        _schedule(time) = newInterview
+        ' Sessions are keyed by StartTime and interviewer. Assigning through the indexer rather
+        ' than Add means a booking at a StartTime the interviewer already holds replaces that
+        ' session instead of throwing.
+        _schedule((time, interviewerID)) = newInterview
         SetCandidateStatus(candidateID, "Scheduled")
         AddHistory($"Scheduled {session}: candidate {candidateID} with interviewer {interviewerID} at {time}")
 
@@ -217,7 +218,7 @@ Public Class Sf0i
         If res IsNot Nothing Then
             Dim completed As Interview = res
             completed.Status = "Completed"
-            _schedule(completed.StartTime) = completed
+            _schedule((completed.StartTime, completed.InterviewerID)) = completed
             If HasCandidateCompletedInterview(completed.CandidateID) Then
                 SetCandidateStatus(completed.CandidateID, GetOutcomeForFeedback(completed.CandidateID))
             End If
@@ -363,7 +364,7 @@ Public Class Sf0i
         action = Sub()
                      If candidateList.Count = 0 Or interviewerList.Count = 0 Then Return
                      Dim firstCandidate = candidateList.First
-                     Dim availableInterviewer = interviewerList.FirstOrDefault(Function(i) i.Availability AndAlso CanScheduleInterviewPerDay(i.ID, time))
+                     Dim availableInterviewer = interviewerList.FirstOrDefault(Function(i) i.Availability AndAlso Not _schedule.ContainsKey((time, i.ID)) AndAlso CanScheduleInterviewPerDay(i.ID, time))
                      If availableInterviewer.ID Is Nothing Then Return
                      ScheduleInterview(firstCandidate.ID, availableInterviewer.ID, time, Nothing, Nothing)
                      candidateList.RemoveAt(0)
@@ -468,6 +469,10 @@ Public Class Sf0i
                 Return 3
             Case "average", "okay"
                 Return 2
+            Case "poor"
+                Return -3
+            Case "unacceptable"
+                Return -5
             Case Else
                 Return 1
         End Select
@@ -483,7 +488,10 @@ Public Class Sf0i
     End Sub
     Public Async Function SendInterviewResult(candidateEmail As String, subject As String, message As String) As Task
         Using smtpClient As New Net.Mail.SmtpClient("smtp.yourserver.com")
-            smtpClient.Credentials = New Net.NetworkCredential("user@example.com", "password")
+            ' The account comes from SF0I_SMTP_USER and SF0I_SMTP_PASSWORD; without it the mail is
+            ' sent without logging in.
+            Dim smtpUser As String = Environment.GetEnvironmentVariable("SF0I_SMTP_USER")
+            If smtpUser IsNot Nothing Then smtpClient.Credentials = New Net.NetworkCredential(smtpUser, Environment.GetEnvironmentVariable("SF0I_SMTP_PASSWORD"))
 
             Dim mail As New Net.Mail.MailMessage("no-reply@example.com", candidateEmail, subject, message)
             ' The body is rendered as HTML, so plain-text line breaks in message collapse.

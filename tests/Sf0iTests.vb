@@ -86,6 +86,7 @@ Public Class Sf0iTests
         Dim sf As New Sf0i()
         Assert.Equal(5, sf.GetWordCountScore("strong communication skills"))
         Assert.Equal(1, sf.GetWordCountScore("xyz qwerty"))
+        Assert.Equal(1, sf.GetWordCountScore("poor communication skills"))
     End Sub
 
     <Fact>
@@ -122,6 +123,9 @@ Public Class Sf0iTests
         Assert.Throws(Of InvalidOperationException)(Sub() sf.ScheduleInterview(john, "INTV1001", day.AddHours(6), Nothing, Nothing))
         sf.ScheduleInterview(john, "INTV1001", day.AddDays(1), Nothing, Nothing)
         Assert.Equal(6, sf.CountTotalInterviews())
+        sf.ScheduleInterview(CandidateID(sf, 1), "INTV1002", day, Nothing, Nothing)
+        Assert.Equal(7, sf.CountTotalInterviews())
+        Assert.Equal(6, CInt(sf.GetInterviewerSchedule("INTV1001").Count))
     End Sub
 
     <Fact>
@@ -239,9 +243,10 @@ Public Class Sf0iTests
         Assert.Equal("Pending", CStr(sf.FindCandidateByID(CandidateID(sf, 0)).Status))
 
         sf.SendInterviewInvitation(sf.GetAllCandidates(), sf.GetAvailableInterviewers(), time)
-        For index = 0 To 2
-            Assert.Equal("Scheduled", CStr(sf.FindCandidateByID(CandidateID(sf, index)).Status))
-        Next
+        Assert.Equal(2, sf.CountTotalInterviews())
+        Assert.Equal("Scheduled", CStr(sf.FindCandidateByID(CandidateID(sf, 0)).Status))
+        Assert.Equal("Scheduled", CStr(sf.FindCandidateByID(CandidateID(sf, 1)).Status))
+        Assert.Equal("Pending", CStr(sf.FindCandidateByID(CandidateID(sf, 2)).Status))
 
         Dim fullDay = time.AddDays(1)
         For offset = 1 To 5
