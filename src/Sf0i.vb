@@ -120,11 +120,11 @@ Public Class Sf0i
     Public Function GetAllCandidates()
         Return _candidates.ToList()
     End Function
-    Public Sub AddInterviewer(id As String, name As String, role As String, available As Boolean, maxPerDay As Integer)
+    Public Sub AddInterviewer(id As String, name As String, department As String, available As Boolean, maxPerDay As Integer)
         Dim i As New Interviewer With {
             .ID = id,
             .Name = name,
-            .Department = role,
+            .Department = department,
             .Availability = available,
             .MaxInterviewsPerDay = maxPerDay
         }
@@ -148,13 +148,13 @@ Public Class Sf0i
             Throw New InvalidOperationException("Interviewer cannot schedule more interviews today.")
         End If
 
-        Dim session As String = GenerateID("SESS")
+        Dim sessionID As String = GenerateID("SESS")
         ' EndTime is always StartTime plus the configured default. For example, 10:00 with 45
         ' minutes ends at 10:45, and no per-call duration is taken here.
         Dim endTime As Date = time.AddMinutes(_settings.DefaultDurationMinutes)
 
         Dim newInterview As New Interview With {
-            .SessionID = session,
+            .SessionID = sessionID,
             .CandidateID = candidateID,
             .InterviewerID = interviewerID,
             .StartTime = time,
@@ -168,7 +168,7 @@ Public Class Sf0i
         ' session instead of throwing.
         _schedule((time, interviewerID)) = newInterview
         SetCandidateStatus(candidateID, "Scheduled")
-        AddHistory($"Scheduled {session}: candidate {candidateID} with interviewer {interviewerID} at {time}")
+        AddHistory($"Scheduled {sessionID}: candidate {candidateID} with interviewer {interviewerID} at {time}")
 
         Return
     End Sub
@@ -190,8 +190,8 @@ Public Class Sf0i
                 Where i.ID = id).Any()
     End Function
     Private Function CanScheduleInterviewPerDay(interviewerID As String, day As DateTime) As Boolean
-        Dim todayInterviewCount As Integer = _schedule.Values.Where(Function(i) i.InterviewerID = interviewerID AndAlso i.StartTime.Date = day.Date).Count()
-        Return todayInterviewCount < _settings.MaxInterviewPerDay
+        Dim dayInterviewCount As Integer = _schedule.Values.Where(Function(i) i.InterviewerID = interviewerID AndAlso i.StartTime.Date = day.Date).Count()
+        Return dayInterviewCount < _settings.MaxInterviewPerDay
     End Function
     Public Function GetInterviewerSchedule(interviewerID As String)
         ' Only sessions starting strictly after the current local time are returned.
@@ -248,12 +248,12 @@ Public Class Sf0i
         End If
     End Function
     ''' <summary>
-    ''' The argument is matched against CandidateID, so this gathers every session of that
-    ''' candidate and returns feedback on any of them, or an empty list.
+    ''' This takes a candidate ID, gathers every session of that candidate and returns feedback
+    ''' on any of them, or an empty list.
     ''' </summary>
-    Public Function GetFeedbackForInterview(sessionID As String)
+    Public Function GetFeedbackForInterview(candidateID As String)
         Dim sessionIDs = (From i In _schedule.Values
-                          Where i.CandidateID = sessionID).Select(Function(i) i.SessionID).ToList()
+                          Where i.CandidateID = candidateID).Select(Function(i) i.SessionID).ToList()
         Return (From f In _feedbacks
                 Where sessionIDs.Contains(f.InterviewSessionID)).ToList()
     End Function
@@ -375,11 +375,11 @@ Public Class Sf0i
     End Sub
     Public Sub GenerateInterviewReportFile(reportData As Object, filePath As String)
         Using writer As New IO.StreamWriter(filePath)
-            Dim data = reportData.GetType()
+            Dim reportType = reportData.GetType()
             writer.WriteLine($"=== Report Generated on {Now} ===")
             writer.WriteLine(New String("-"c, 40))
 
-            For Each prop In data.GetProperties()
+            For Each prop In reportType.GetProperties()
                 Dim value = prop.GetValue(reportData, Nothing)
                 ' Each line is a name padded to 20 characters, then the value. For example,
                 ' Count with value 3 gives "Count" plus 15 spaces, then ": 3".
@@ -436,15 +436,15 @@ Public Class Sf0i
     Public Function GetWordCountScore(ByVal text As String) As Integer
 
         ' Positive and negative keywords to analyze
-        Dim positiveTerms As String() = {"excellent", "strong", "good", "average", "poor", "unacceptable"}
+        Dim sentimentTerms As String() = {"excellent", "strong", "good", "average", "poor", "unacceptable"}
         ' Skill words count only on an exact lower-case match, so "skills." with a trailing
         ' period is not counted.
         Dim skillKeywords As String() = {"teamwork", "communication", "leadership", "skills", "knowledge"}
 
         ' Score based on positive/negative words
         Dim sentimentScore As Integer = (From word In text.Split(" "c).ToList()
-                                         Where positiveTerms.Any(Function(term) term.StartsWith(word.Substring(0, Math.Min(3, word.Length)), StringComparison.OrdinalIgnoreCase))
-                                         Select GetSentimentScore(word, positiveTerms)).Sum()
+                                         Where sentimentTerms.Any(Function(term) term.StartsWith(word.Substring(0, Math.Min(3, word.Length)), StringComparison.OrdinalIgnoreCase))
+                                         Select GetSentimentScore(word, sentimentTerms)).Sum()
 
         ' Score based on skill mentions
         Dim skillScore As Integer = (From word In text.Split(" "c).ToList()
