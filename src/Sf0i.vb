@@ -169,8 +169,6 @@ Public Class Sf0i
         _schedule((time, interviewerID)) = newInterview
         SetCandidateStatus(candidateID, "Scheduled")
         AddHistory($"Scheduled {sessionID}: candidate {candidateID} with interviewer {interviewerID} at {time}")
-
-        Return
     End Sub
     Private Sub SetCandidateStatus(candidateID As String, status As String)
         Dim index As Integer = _candidates.FindIndex(Function(c) c.ID = candidateID)
@@ -224,7 +222,6 @@ Public Class Sf0i
             End If
         End If
         AddHistory($"Feedback {fb.FeedbackID} for session {sessionID}: rating {rating}")
-        Return
     End Sub
     Private Function FindInterviewBySessionID(sessionID) As Object
         Dim match = (From i In _schedule.Values
@@ -238,7 +235,7 @@ Public Class Sf0i
         Return _schedule.Values.All(Function(i) i.CandidateID <> candidateID OrElse i.Status = "Completed")
     End Function
     Private Function GetOutcomeForFeedback(candidateID As String) As String
-        Dim averageRating As Object = GetFeedbackSummary(candidateID).AverageRating
+        Dim averageRating As Double = GetFeedbackSummary(candidateID).AverageRating
         If averageRating >= 4.0 Then
             Return "Hired"
         ElseIf averageRating >= 3.0 Then
@@ -342,7 +339,7 @@ Public Class Sf0i
     End Function
     Public Function GetFeedbackSummary(candidateID As String) As Object
         Dim feedbacks As List(Of Feedback) = GetFeedbackForInterview(candidateID)
-        Dim summary As Object = New FeedbackSummary()
+        Dim summary As New FeedbackSummary()
         If feedbacks.Count = 0 Then
             summary.NoFeedback = True
             Return summary
@@ -392,11 +389,9 @@ Public Class Sf0i
 
 
     Public Function FilterCandidates(parameters As Dictionary(Of String, Object))
-        Dim filter As Func(Of Candidate, Boolean) = Function(c) True
         Dim minExperience As Integer = CInt(parameters("ExperienceLevel"))
-        filter = Function(c) c.ExperienceLevel >= minExperience
         Return (From c In _candidates
-                Where filter(c)).ToList()
+                Where c.ExperienceLevel >= minExperience).ToList()
     End Function
     Private Shared Sub TransformBytes(data As Byte(), keys As String(), lastIndex As Integer)
         Dim count As Integer = lastIndex
